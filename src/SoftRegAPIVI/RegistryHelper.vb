@@ -27,9 +27,9 @@ Public Class MyMd5
 
             'store the hash value into a very long hex string
             For Each b In bs
-                ' Each byte becomes two uppercase hex digits, so the 16-byte digest gives 32
-                ' characters; byte 10 gives "0A".
-                sb.Append(b.ToString("x2").ToUpper())
+                ' Each byte becomes two lowercase hex digits, so the 16-byte digest gives 32
+                ' characters; byte 10 gives "0a".
+                sb.Append(b.ToString("x2"))
             Next
 
             Return sb.ToString()
