@@ -28,9 +28,9 @@ Public Class LoginTests
     Public Sub RefusedSignInGivesTheServiceText()
         Assert.True(LoginHelper.DoLogin("bob", "right", True, info))
         Assert.False(LoginHelper.DoLogin("bob", "wrong", True, info))
-        Assert.NotEqual("", info)
+        Assert.Contains("密码错误", info)
         Assert.False(LoginHelper.DoLogin("", "pwd", True, info))
-        Assert.NotEqual("", info)
+        Assert.Contains("用户名不能为空", info)
     End Sub
 
     <Fact>
