@@ -267,7 +267,7 @@ Public Class LoginHelper
         Dim obj As New Login
         strRet = obj.SetUsalPC(strName, pcname)
 
-        If strRet.IndexOf("|OK$") > 0 Then Return True
+        If strRet IsNot Nothing AndAlso strRet.IndexOf("|OK$") > 0 Then Return True
 
         Return False
     End Function
@@ -284,7 +284,7 @@ Public Class LoginHelper
         Dim obj As New Login
         strRet = obj.GetIsUsalPC(strName, pcname)
 
-        If strRet.IndexOf("|OK$") > 0 Then Return True
+        If strRet IsNot Nothing AndAlso strRet.IndexOf("|OK$") > 0 Then Return True
 
         Return False
     End Function

@@ -87,6 +87,7 @@ Public Class RegistryHelper
 
             If regKeyCurApp IsNot Nothing Then
                 value = CStr(regKeyCurApp.GetValue(key, defaultValue))
+                regKeyCurApp.Close()
             End If
         Catch ex As System.Exception
 
@@ -106,6 +107,7 @@ Public Class RegistryHelper
 
             If regKeyCurApp IsNot Nothing Then
                 regKeyCurApp.SetValue(key, v)
+                regKeyCurApp.Close()
                 success = True
             End If
         Catch ex As System.Exception
@@ -122,6 +124,7 @@ Public Class RegistryHelper
 
             If regKeyCurApp IsNot Nothing Then
                 value = CStr(regKeyCurApp.GetValue(key, defaultValue))
+                regKeyCurApp.Close()
             End If
         Catch ex As System.Exception
 
@@ -140,6 +143,7 @@ Public Class RegistryHelper
 
             If regKeyCurApp IsNot Nothing Then
                 regKeyCurApp.SetValue(key, v)
+                regKeyCurApp.Close()
                 success = True
             End If
         Catch ex As System.Exception
