@@ -1,5 +1,3 @@
-Imports simpleDES3_net.SoftRegAPI
-
 ''' <summary>
 ''' 专为基础版编写的一个Vip注册辅助类
 ''' </summary>
