@@ -238,8 +238,6 @@ Public Class LoginHelper
 
             If re.IndexOf("|OK$") > 0 Then
                 info = ""
-                Dim pos As Integer
-                pos = re.LastIndexOf("$")
                 SetLocalLogin(userName, pwd)
                 SetRemeberPwd(True)
                 SetLastLoginDate(DateTime.Now)
